@@ -30,7 +30,7 @@ Public Class Form1
 
     Public Sub GetInstallFileUpdates()
         Try
-            Dim SoftProAddinUpdates As New com.mivenix.www.SoftProAddinInstall
+            Dim SoftProAddinUpdates As New SoftProAddinInstall.SoftProAddinInstallSoapClient("SoftProAddinInstallSoap", My.MySettings.Default.BelraNia_com_mivenix_www_SoftProAddinInstall)
             InstallFilesDT = SoftProAddinUpdates.GetUpdate("YOUR_UPDATE_SERVICE_KEY")
         Catch ex As Exception
 
@@ -41,8 +41,8 @@ Public Class Form1
 
         Dim myprocess As Process
         For Each myprocess In Process.GetProcesses()
-            Dim p_name As String = myprocess.ProcessName
             Try
+                Dim p_name As String = myprocess.ProcessName
                 If myprocess.MainModule.FileName.ToLower.Contains("\select.exe") Then
                     SoftProIsRunning = True
                     Exit For
@@ -69,6 +69,7 @@ Public Class Form1
         If System.IO.File.Exists(SoftProSelectDirectory & "\MiveNixC.dll") Then
             btnInstall.Text = "Update MiveNix SoftPro Addin"
             isUpdate = True
+            btn_Uninstall.Enabled = True
         End If
     End Sub
 
@@ -95,7 +96,7 @@ Public Class Form1
             SoftProSelectDirectory = txt_SoftProSelectDirectory.Text
 
             If cb_BackupSoftPro.Checked Then
-                Dim SoftProBackupDir As String = Replace(SoftProSelectDirectory, "\Select", "\Select_Backup " & Format(Now, "yyyyMMdd hhmmss"))
+                Dim SoftProBackupDir As String = System.Text.RegularExpressions.Regex.Replace(SoftProSelectDirectory, "([\\/])Select", "$1Select_Backup " & Format(Now, "yyyyMMdd hhmmss"))
                 Try
                     If cb_BackupSoftPro.Checked Then
                         AddLog("************************************************************************************************************")
@@ -283,6 +284,7 @@ Public Class Form1
         If System.IO.File.Exists(SoftProSelectDirectory & "\MiveNixC.dll") Then
             btnInstall.Text = "Update MiveNix SoftPro Addin"
             isUpdate = True
+            btn_Uninstall.Enabled = True
         End If
 
     End Sub
