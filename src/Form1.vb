@@ -96,7 +96,8 @@ Public Class Form1
             SoftProSelectDirectory = txt_SoftProSelectDirectory.Text
 
             If cb_BackupSoftPro.Checked Then
-                Dim SoftProBackupDir As String = System.Text.RegularExpressions.Regex.Replace(SoftProSelectDirectory, "([\\/])Select", "$1Select_Backup " & Format(Now, "yyyyMMdd hhmmss"))
+                Dim SoftProBackupDir As String = Replace(SoftProSelectDirectory, "\Select", "\Select_Backup " & Format(Now, "yyyyMMdd hhmmss"))
+                If SoftProBackupDir = SoftProSelectDirectory Then SoftProBackupDir = SoftProSelectDirectory.TrimEnd("\"c, "/"c) & "_Backup " & Format(Now, "yyyyMMdd hhmmss")
                 Try
                     If cb_BackupSoftPro.Checked Then
                         AddLog("************************************************************************************************************")
@@ -163,6 +164,7 @@ Public Class Form1
             End Try
 
 
+            Dim RegisterFailed As Boolean = False
             If System.IO.File.Exists(SoftProSelectDirectory & "\MiveNixC.dll") Then
 
                 Try
@@ -192,23 +194,29 @@ Public Class Form1
                     If result.Contains("Access to the registry key") And result.Contains("is denied") Then
                         AddLog("Could not Register MiveNix Add with SoftPro Installer must be RUN AS Administrator")
                         MessageBox.Show("Could not Register MiveNix Add with SoftPro Installer must be RUN AS Administrator", "RUN AS Administrator")
+                        RegisterFailed = True
                     End If
                     If result.Contains("Could not load file or assembly") Then
                         AddLog("Could not Register MiveNix Add with SoftPro Installer")
                         MessageBox.Show("Could not Register MiveNix Add with SoftPro Installer, Contact MiveNix Support.", "Unable to register")
+                        RegisterFailed = True
                     End If
                     AddLog(result)
                     output.Close()
+                    CMD.Dispose()
                     AddLog("Register SoftPro Complete")
                 Catch ex As Exception
                     AddLog("Could not Register MiveNix Add with SoftPro")
                     MessageBox.Show("Could not Register MiveNix Add with SoftPro ", "Error")
                     Timer1.Enabled = False
+                    Exit Sub
                 End Try
             Else
                 AddLog("Files Missing: Could not Register MiveNix Add with SoftPro Installer")
                 MessageBox.Show("Files Missing: Could not Register MiveNix Add with SoftPro Installer, Contact MiveNix Support.", "Unable to register")
+                Exit Sub
             End If
+            If RegisterFailed Then Exit Sub
 
             If isUpdate Then
                 MsgBox("Update Complete - You can open SoftPro.", vbOKCancel, "Update Complete")
@@ -285,6 +293,9 @@ Public Class Form1
             btnInstall.Text = "Update MiveNix SoftPro Addin"
             isUpdate = True
             btn_Uninstall.Enabled = True
+        Else
+            btnInstall.Text = "Install MiveNix SoftPro Addin"
+            isUpdate = False
         End If
 
     End Sub
@@ -333,6 +344,7 @@ Public Class Form1
 
 
         output.Close()
+        CMD.Dispose()
 
         AddLog(result)
         AddLog("************************************************************************************************************")

@@ -19,6 +19,7 @@ Module Module1
             End If
         Catch ex As Exception
             If ex IsNot Nothing Then
+                MsgBox(ex.Message, vbOKCancel, "Installation Error")
             End If
         End Try
 

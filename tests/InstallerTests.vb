@@ -118,8 +118,10 @@ Public Class InstallerTests
         Using Installer As Form1 = OpenInstaller()
             ClickInstall(Installer, Folder)
             Assert.Equal({"Install Complete"}, Captions)
+            ' The folder's path, with "/", lacks "\Select": the backup still goes beside it and the folder keeps its files.
             Dim Backup As String = Directory.GetDirectories(Path.GetDirectoryName(Folder), "Select_Backup *").Single()
             Assert.Equal({"Existing.cfg"}, Directory.GetFiles(Backup).Select(AddressOf Path.GetFileName))
+            Assert.Equal("old Existing.cfg", File.ReadAllText(Path.Combine(Folder, "Existing.cfg")))
             Assert.Equal(Served("MiveNix", "MiveNixC.dll"), File.ReadAllBytes(Path.Combine(Folder, "MiveNixC.dll")))
             Assert.Equal(Served("Support", "MiveNixHelp.txt"), File.ReadAllBytes(Path.Combine(Folder, "MiveNixHelp.txt")))
             Assert.Contains("Package MiveNixC.dll registered in " & Folder, Installer.rtb_Log.Text)
