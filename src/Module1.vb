@@ -10,8 +10,8 @@ Module Module1
             Dim id As WindowsIdentity = WindowsIdentity.GetCurrent()
             Dim p As New WindowsPrincipal(id)
             If Not p.IsInRole(WindowsBuiltInRole.Administrator) And Not System.Environment.MachineName.ToLower.Contains("devworkstation") Then
-                Dim msgMissingSysID As String = "You must run this application as administrator." & vbCrLf & Application.ExecutablePath
-                MsgBox(msgMissingSysID, vbOKCancel, "RUN AS ADMINISTRATOR")
+                Dim msgRunAsAdministrator As String = "You must run this application as administrator." & vbCrLf & Application.ExecutablePath
+                MsgBox(msgRunAsAdministrator, vbOKCancel, "RUN AS ADMINISTRATOR")
                 Application.Exit()
             Else
                 'Clean Start
