@@ -42,7 +42,6 @@ Public Class Form1
         Dim myprocess As Process
         For Each myprocess In Process.GetProcesses()
             Try
-                Dim p_name As String = myprocess.ProcessName
                 If myprocess.MainModule.FileName.ToLower.Contains("\select.exe") Then
                     SoftProIsRunning = True
                     Exit For
@@ -170,7 +169,7 @@ Public Class Form1
                 Try
                     AddLog("************************************************************************************************************")
                     AddLog("Register SoftPro")
-                    Dim CMD As Process = New Process()
+                    Dim CMD As Process
                     Dim cmdStartInfo As System.Diagnostics.ProcessStartInfo
                     cmdStartInfo = New System.Diagnostics.ProcessStartInfo("cmd.exe")
                     cmdStartInfo.CreateNoWindow = True
